@@ -9,7 +9,7 @@ Public Class ChatSessionsService
             If chatSession.ChatSessionID = 0 Then
                 _db.ChatSessions.Add(chatSession)
             Else
-                _db.Entry(chatSession).State = Data.EntityState.Modified
+                _db.Entry(chatSession).State = Data.Entity.EntityState.Modified
             End If
             Return (_db.SaveChanges() <> 0)
         End Using

@@ -7,7 +7,7 @@ Public Class DepartmentService
             If department.DepartmentID = 0 Then
                 _db.Departments.Add(department)
             Else
-                _db.Entry(department).State = Data.EntityState.Modified
+                _db.Entry(department).State = Data.Entity.EntityState.Modified
             End If
             ' True only when at least one row was written. Database errors are raised as
             ' exceptions rather than returned as False.

@@ -2,7 +2,7 @@
 ''' Operator assigned to a department. ChatSessions holds only a count of chats, not the sessions
 ''' themselves.
 ''' </summary>
-Public Class DepartmentUser
+Partial Public Class DepartmentUser
     Inherits BaseEntity
 
 #Region " Properties "

@@ -1,26 +1,10 @@
 Imports System.Data.Entity.ModelConfiguration
 
 ''' <summary>
-''' Operator belonging to one department. It has no Save method or service of its own.
+''' Operator belonging to one department.
 ''' </summary>
-Public Class DepartmentUser
+Partial Public Class DepartmentUser
     Inherits BaseEntity
-
-    Public Property DepartmentUserID As Integer
-
-    ''' <summary>
-    ''' This is an Integer column, not a link to ChatSessions records. Its mapping below adds no
-    ''' constraint.
-    ''' </summary>
-    Public Property ChatSessions As Integer
-
-    Public Property UserKey As String
-
-    Public Property DisplayName As String
-
-    Public Property Department As Department
-
-    Public Property DepartmentID As Integer
 
 End Class
 

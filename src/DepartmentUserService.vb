@@ -9,7 +9,7 @@ Public Class DepartmentUserService
             If departmentUser.DepartmentUserID = 0 Then
                 _db.DepartmentUsers.Add(departmentUser)
             Else
-                _db.Entry(departmentUser).State = Data.EntityState.Modified
+                _db.Entry(departmentUser).State = Data.Entity.EntityState.Modified
             End If
             Return (_db.SaveChanges() <> 0)
         End Using

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Named setting whose Value is kept as a string, so callers convert it themselves.
 ''' </summary>
-Public Class Setting
+Partial Public Class Setting
     Inherits BaseEntity
 
 #Region " Properties "

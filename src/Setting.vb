@@ -4,15 +4,8 @@ Imports System.Data.Entity.ModelConfiguration
 ''' Named setting stored as text. The mapping limits Name to 100 characters but does not make it
 ''' unique.
 ''' </summary>
-Public Class Setting
+Partial Public Class Setting
     Inherits BaseEntity
-
-    Public Property SettingID As Integer
-
-    Public Property Name As String
-
-    Public Property Value As String
-
 
 End Class
 

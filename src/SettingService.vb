@@ -7,7 +7,7 @@ Public Class SettingService
             If setting.SettingID = 0 Then
                 _db.Settings.Add(setting)
             Else
-                _db.Entry(setting).State = Data.EntityState.Modified
+                _db.Entry(setting).State = Data.Entity.EntityState.Modified
             End If
             Return (_db.SaveChanges() <> 0)
         End Using
