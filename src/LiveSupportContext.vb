@@ -4,8 +4,8 @@ Imports System.Data.Entity.Infrastructure
 Public Class LiveSupportContext
     Inherits DbContext
     Public Sub New(ByVal connection As DbConnection, ByVal model As DbCompiledModel)
-        ' Passing False means disposing the context does not dispose the connection.
-        MyBase.New(connection, model, False)
+        ' Passing True means disposing the context also disposes the connection.
+        MyBase.New(connection, model, True)
     End Sub
     Public Property Settings() As DbSet(Of Setting)
     Public Property Departments() As DbSet(Of Department)

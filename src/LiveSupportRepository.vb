@@ -105,7 +105,9 @@ Public Class LiveSupportRepository
 
     Public Function DeleteDepartment(departmentID As Integer) As Boolean Implements ILiveSupportRepository.DeleteDepartment
         Using db As New LiveSupportEntities
-            db.Departments.Remove(db.Departments.Where(Function(d) d.DepartmentID = departmentID).FirstOrDefault)
+            Dim department = db.Departments.Where(Function(d) d.DepartmentID = departmentID).FirstOrDefault
+            If department Is Nothing Then Return False
+            db.Departments.Remove(department)
             ' Sessions are deleted and committed in a separate context before the department
             ' removal is saved here.
             DeleteChatSession(departmentID)
@@ -128,7 +130,9 @@ Public Class LiveSupportRepository
     End Function
     Public Function DeleteChatSession(customerKey As String) As Boolean Implements ILiveSupportRepository.DeleteChatSession
         Using db As New LiveSupportEntities
-            db.ChatSessions.Remove(db.ChatSessions.Where(Function(c) c.CustomerKey = customerKey).FirstOrDefault)
+            Dim chatSession = db.ChatSessions.Where(Function(c) c.CustomerKey = customerKey).FirstOrDefault
+            If chatSession Is Nothing Then Return False
+            db.ChatSessions.Remove(chatSession)
             Return db.SaveChanges <> 0
 
         End Using

@@ -13,10 +13,10 @@ Public Module ModCommon
     End Function
     Private Function CreateSqlCeconnection() As DbConnection
         Dim factory = New SqlCeConnectionFactory("System.Data.SqlServerCe.4.0")
-        ' The database file is located relative to the folder of the current request, and
+        ' The database file is located under the application's root folder, and
         ' HttpContext.Current must be set, so this only works while an ASP.NET request is being
         ' handled.
-        Return factory.CreateConnection(String.Format("Data Source={0};Persist Security Info=False", Path.Combine(HttpContext.Current.Server.MapPath("."), "App_Data\LiveSupport.sdf")))
+        Return factory.CreateConnection(String.Format("Data Source={0};Persist Security Info=False", Path.Combine(HttpContext.Current.Server.MapPath("~"), "App_Data\LiveSupport.sdf")))
     End Function
     Function CreateDbModelBuilder() As DbCompiledModel
         ' The model is compiled on the first call and then reused for every context. The provider

@@ -35,6 +35,9 @@ Public Class DataTests
         install.Initialize()
 
         Assert.Equal(department.DepartmentName, _repository.FindDepartment(department.DepartmentID).DepartmentName)
+
+        System.Web.HttpContext.Current.RewritePath("~/Pages/Chat.aspx")
+        Assert.Contains("=" & IO.Path.Combine(Site.Folder, "App_Data\LiveSupport.sdf") & ";", ModCommon.CreateDbConnection().ConnectionString)
     End Sub
 
     <Fact>
@@ -88,6 +91,7 @@ Public Class DataTests
         Assert.Null(_repository.FindDepartment(department.DepartmentID))
         Assert.Null(_repository.FindDepartmentUser(user.UserKey))
         Assert.Null(_repository.FindChatSession("deleted-customer", user.UserKey, department.DepartmentID))
+        Assert.False(_repository.DeleteDepartment(department.DepartmentID))
     End Sub
 
     <Fact>
@@ -150,6 +154,7 @@ Public Class DataTests
 
         Assert.True(_repository.DeleteChatSession(customer))
         Assert.Empty(_repository.GetChatSessionList(customer))
+        Assert.False(_repository.DeleteChatSession(customer))
 
         NewChat(department, customer, "op3")
         Assert.True(_repository.DeleteChatSession(department.DepartmentID))

@@ -12,10 +12,11 @@ Public Module Site
         DbConfiguration.SetConfiguration(New SqlCeConfiguration)
     End Sub
 
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "LiveSupportSite")
+
     Public Sub Open()
-        Dim folder = Path.Combine(Path.GetTempPath(), "LiveSupportSite")
-        Directory.CreateDirectory(Path.Combine(folder, "App_Data"))
-        AppDomain.CurrentDomain.SetData(".appPath", folder)
+        Directory.CreateDirectory(Path.Combine(Folder, "App_Data"))
+        AppDomain.CurrentDomain.SetData(".appPath", Folder)
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
         HttpContext.Current = New HttpContext(New SimpleWorkerRequest("", "", New StringWriter()))
     End Sub
