@@ -28,10 +28,10 @@ Public Module ModCommon
     End Function
     Function GetBuilder() As DbModelBuilder
         Dim result As New DbModelBuilder
-        result.Configurations.Add(Activator.CreateInstance(GetType(SettingMap)))
-        result.Configurations.Add(Activator.CreateInstance(GetType(DepartmentMap)))
-        result.Configurations.Add(Activator.CreateInstance(GetType(DepartmentUserMap)))
-        result.Configurations.Add(Activator.CreateInstance(GetType(ChatSessionMap)))
+        result.Configurations.Add(New SettingMap())
+        result.Configurations.Add(New DepartmentMap())
+        result.Configurations.Add(New DepartmentUserMap())
+        result.Configurations.Add(New ChatSessionMap())
         ' Without this convention, Entity Framework does not create or check its EdmMetadata table
         ' in the file.
         result.Conventions.Remove(Of IncludeMetadataConvention)()
