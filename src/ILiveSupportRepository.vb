@@ -26,7 +26,7 @@ Public Interface ILiveSupportRepository
     Function DeleteChatSession(ByVal customerKey As String) As Boolean
 #End Region
 
-#Region " Retieve "
+#Region " Retrieve "
     ''' <summary>
     ''' With no As clause these three return Object, so callers must cast the result.
     ''' </summary>
