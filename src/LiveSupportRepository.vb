@@ -91,9 +91,9 @@ Public Class LiveSupportRepository
 
     Public Function DeleteUsers(departmentID As Integer) As Boolean Implements ILiveSupportRepository.DeleteUsers
         Using db As New LiveSupportEntities
-            Dim du = (From d As DepartmentUser In db.DepartmentUsers Where d.DepartmentID = departmentID Select d).ToList
-            For Each dp As DepartmentUser In du
-                db.DepartmentUsers.Remove(dp)
+            Dim users = (From d As DepartmentUser In db.DepartmentUsers Where d.DepartmentID = departmentID Select d).ToList
+            For Each user As DepartmentUser In users
+                db.DepartmentUsers.Remove(user)
             Next
             ' DeleteChatSession uses its own context and commits at once, before this SaveChanges.
             ' The result reflects only removed operators, so a department with no operators
@@ -118,9 +118,9 @@ Public Class LiveSupportRepository
 
     Public Function DeleteChatSession(departmentID As Integer) As Boolean Implements ILiveSupportRepository.DeleteChatSession
         Using db As New LiveSupportEntities
-            Dim cs = (From c As ChatSessions In db.ChatSessions Where c.DepartmentID = departmentID Select c).ToList
-            For Each dp As ChatSessions In cs
-                db.ChatSessions.Remove(dp)
+            Dim sessions = (From c As ChatSessions In db.ChatSessions Where c.DepartmentID = departmentID Select c).ToList
+            For Each session As ChatSessions In sessions
+                db.ChatSessions.Remove(session)
             Next
             ' SaveChanges returns the count of rows written, so this is False when the department
             ' had no sessions.
