@@ -79,7 +79,7 @@ Public Class LiveSupportRepository
         Using db As New LiveSupportEntities
             ' ToList runs the query before the context is disposed. The anonymous rows are
             ' returned as Object, so callers cannot reach their fields through static typing.
-            Return (From d As Department In db.Departments Order By d.DepartmentName Select New With {.DepartmentName = (d.DepartmentName), .DepartmentID = d.DepartmentID, .Users = (From u As DepartmentUser In d.DepartmentUsers Select New With {.UserKey = u.UserKey, .DisplayName = u.DisplayName})}).ToList
+            Return (From d As Department In db.Departments Order By d.DepartmentName Select New With {.DepartmentName = d.DepartmentName, .DepartmentID = d.DepartmentID, .Users = (From u As DepartmentUser In d.DepartmentUsers Select New With {.UserKey = u.UserKey, .DisplayName = u.DisplayName})}).ToList
         End Using
     End Function
 
@@ -140,7 +140,7 @@ Public Class LiveSupportRepository
 
     Public Function GetDepartment(departmentID As Integer) As Object Implements ILiveSupportRepository.GetDepartment
         Using db As New LiveSupportEntities
-            Return (From d As Department In db.Departments Order By d.DepartmentName Where d.DepartmentID = departmentID Select New With {.DepartmentName = (d.DepartmentName), .DepartmentID = d.DepartmentID, .Users = (From u As DepartmentUser In d.DepartmentUsers Select New With {.UserKey = u.UserKey, .DisplayName = u.DisplayName})}).FirstOrDefault
+            Return (From d As Department In db.Departments Order By d.DepartmentName Where d.DepartmentID = departmentID Select New With {.DepartmentName = d.DepartmentName, .DepartmentID = d.DepartmentID, .Users = (From u As DepartmentUser In d.DepartmentUsers Select New With {.UserKey = u.UserKey, .DisplayName = u.DisplayName})}).FirstOrDefault
         End Using
     End Function
 
